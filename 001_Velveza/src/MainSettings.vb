@@ -1,0 +1,10 @@
+<Serializable()>
+Public Class MainSettings
+        Public UserLogin As String = "Administrator"
+        Public UserPassword As String = "<DEFAULT_PASSWORD_HASH>"
+        Public SavePassword As Boolean = True
+        ''' <summary>
+        ''' New instances carry default ConnectionSettings rather than Nothing.
+        ''' </summary>
+        Public ConnectionSettings As New ConnectionSettings
+End Class
