@@ -324,7 +324,7 @@ Friend Module MainModule
 				Host = Host.Substring(0, i2)
 			End If
 
-			CSRV = GetVelvezaInstance(Protocol, Host, Port, MainSetting.ConnectionSettings.URI)
+			CSRV = CommonModule.CreateVelvezaInstance(Protocol, Host, Port, MainSetting.ConnectionSettings.URI)
 		Catch ex As Exception
 			If Not TypeOf ex Is Threading.ThreadAbortException Then
 				ConnectException = ex
@@ -432,6 +432,19 @@ Friend Module MainModule
 			End If
 			LoadForms()
 		End If
+	End Sub
+
+	Private Sub bgwLoad_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwLoad.DoWork
+		Dim NeedLoad As Integer
+		LoadComponents(CInt(e.Argument), NeedLoad, AddressOf SplashFrm.SetStatusInfo)
+		e.Result = New Integer() {CInt(e.Argument), NeedLoad}
+	End Sub
+
+	Private Sub bgwLoadOthers_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwLoadOthers.DoWork
+		Dim _arguments As Object() = DirectCast(e.Argument, Object())
+		Dim NeedLoad As Integer
+		LoadComponents(CInt(_arguments(0)), NeedLoad, Nothing, DirectCast(_arguments(1), String()))
+		e.Result = New Object() {_arguments, NeedLoad}
 	End Sub
 
 	Public Delegate Sub ProgressDelegate(ByVal s As String, ByVal percent As Integer)
@@ -643,6 +656,14 @@ Friend Module MainModule
 			LoadingFrm = Nothing
 		End If
 		Waiter.Set()
+	End Sub
+
+	Private Sub LoadForms()
+		LoadForms2()
+		Dim frm As Form = Client.Start(AutorizedID_USER, AddressOf GetDistribFile)
+		AppContext.MainForm = frm
+		frm.Show()
+		SplashFrm.Hide()
 	End Sub
 
 	Private Function LoadForms2() As Boolean
