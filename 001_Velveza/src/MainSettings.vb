@@ -1,7 +1,7 @@
 <Serializable()>
 Public Class MainSettings
         Public UserLogin As String = "Administrator"
-        Public UserPassword As String = "<DEFAULT_PASSWORD_HASH>"
+        Public UserPassword As String = ""
         Public SavePassword As Boolean = True
         ''' <summary>
         ''' New instances carry default ConnectionSettings rather than Nothing.
