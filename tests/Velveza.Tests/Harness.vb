@@ -2,6 +2,7 @@ Imports System.IO
 Imports System.Reflection
 Imports System.Runtime.Remoting
 Imports System.Windows.Forms
+Imports Xunit
 
 ''' <summary>
 ''' The loader's state for a test, with the stand-in server on loopback.
@@ -12,6 +13,19 @@ Friend Module Harness
     Friend ReadOnly MainModuleType As Type = GetType(SettingsModule).Assembly.GetType("Velveza.MainModule")
     Friend ServerFolder As String
     Private Server As VelvezaSrv.VelvezaServer
+    ''' <summary>While reset, the server holds every file part back.</summary>
+    Friend ReadOnly FetchGate As New Threading.ManualResetEvent(True)
+
+    Private Class GatedServer
+        Inherits VelvezaSrv.VelvezaServer
+        Public Sub New(ByVal Folder As String)
+            MyBase.New(Folder)
+        End Sub
+        Public Overrides Function GetClient(ByVal FileName As String, ByVal Part As Integer, ByRef Parts As Integer, ByRef Data As Byte()) As Boolean
+            FetchGate.WaitOne()
+            Return MyBase.GetClient(FileName, Part, Parts, Data)
+        End Function
+    End Class
 
     Friend Function NewTempFolder() As String
         Dim folder As String = Path.Combine(Path.GetTempPath(), "VelvezaTests", Guid.NewGuid().ToString("N"))
@@ -28,11 +42,11 @@ Friend Module Harness
                 File.Copy(Path.Combine(bin, fn), Path.Combine(ServerFolder, Path.GetFileName(fn)))
             Next
             Server = VelvezaSrv.ServerModule.StartServer(ServerFolder, TcpPort, HttpPort)
-        Else
-            RemotingServices.Disconnect(Server)
-            Server = New VelvezaSrv.VelvezaServer(ServerFolder)
-            RemotingServices.Marshal(Server, "Velveza/CalberixVelvezaServer")
         End If
+        FetchGate.Set()
+        RemotingServices.Disconnect(Server)
+        Server = New GatedServer(ServerFolder)
+        RemotingServices.Marshal(Server, "Velveza/CalberixVelvezaServer")
         File.Copy(Path.Combine(bin, "Server/client.lst"), Path.Combine(ServerFolder, "client.lst"), True)
         If ClientList IsNot Nothing Then File.WriteAllText(Path.Combine(ServerFolder, "client.lst"), ClientList)
         SettingsModule.SettingsPath = NewTempFolder()
@@ -41,6 +55,8 @@ Friend Module Harness
         MainModule.MainSetting.ConnectionSettings.Port = TcpPort.ToString()
         MainModule.SplashFrm = New SplashForm
         SetField("AppContext", New ApplicationContext(MainModule.SplashFrm))
+        DirectCast(GetField("ResolveList"), IDictionary).Clear()
+        DirectCast(GetField("ResolveListAll"), IDictionary).Clear()
     End Sub
 
     Friend Function CallPrivate(ByVal Name As String, ByVal ParamArray Args As Object()) As Object
@@ -56,14 +72,33 @@ Friend Module Harness
         MainModuleType.GetField(Name, BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Value)
     End Sub
 
+    Friend Function LoadComponents(ByVal Action As Integer, ByVal Progress As List(Of String)) As Boolean
+        Dim args As Object() = {Action, 0, New MainModule.ProgressDelegate(Sub(t, p) Progress.Add(t)), Nothing}
+        Return CBool(MainModuleType.GetMethod("LoadComponents", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, args))
+    End Function
+
+    ''' <summary>Connects to the test server as the loader does after sign-in.</summary>
+    Friend Sub Connect()
+        CommonModule.CSRV = CommonModule.CreateVelvezaInstance("TCP", "localhost", TcpPort.ToString(), MainModule.MainSetting.ConnectionSettings.URI)
+    End Sub
+
+    Friend Sub PumpUntil(ByVal Done As Func(Of Boolean))
+        Dim sw As Stopwatch = Stopwatch.StartNew()
+        While Not Done() AndAlso sw.Elapsed.TotalSeconds < 60
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        End While
+        Assert.True(Done())
+    End Sub
+
     Friend Function Authorize(ByVal ConnectString As String, ByVal LoginString As String) As Integer
         Return CInt(CallPrivate("Authorize", ConnectString, LoginString, False))
     End Function
 End Module
 
 ''' <summary>
-''' Answers the modal windows that the code under test opens, from a timer on the test's thread,
-''' and keeps the text of each (a message box's message, else the window's title).
+''' Answers the modal windows that the code under test opens, on the test's thread when it is idle
+''' and from a timer, and keeps the text of each (a message box's message, else the window's title).
 ''' </summary>
 Friend Class Answerer
     Implements IDisposable
@@ -74,6 +109,7 @@ Friend Class Answerer
 
     Public Sub New(ByVal Answer As Func(Of Form, String, DialogResult))
         Me.Answer = Answer
+        AddHandler Application.Idle, AddressOf Tmr_Tick
         Tmr.Start()
     End Sub
 
@@ -88,6 +124,7 @@ Friend Class Answerer
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        RemoveHandler Application.Idle, AddressOf Tmr_Tick
         Tmr.Dispose()
     End Sub
 End Class
