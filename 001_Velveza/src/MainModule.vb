@@ -695,7 +695,7 @@ Friend Module MainModule
 				End If
 				If ResolveList.ContainsKey(lk.Key) Then
 					If lk.Key.ToUpper.Contains("FastReport".ToUpper) Then
-						Return System.Reflection.Assembly.LoadFile(Path.Combine(ComponentsPath, lk.Value), AppDomain.CurrentDomain.Evidence)
+						Return System.Reflection.Assembly.LoadFile(Path.Combine(ComponentsPath, lk.Value))
 					Else
 						Dim fc As Byte() = SettingsModule.LoadComponent(lk.Value)
 						If Not fc Is Nothing Then

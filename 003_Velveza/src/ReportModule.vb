@@ -16,9 +16,15 @@ Module ReportModule
         AddHandler AppDomain.CurrentDomain.AssemblyResolve, AddressOf MyResolveEventHandler
 
         LoadLocale()
-        Dim a = New Velveza.ReportViewerFormFR
-        Application.Run(a)
+        Application.Run(CreateForm())
     End Sub
+
+    ' The form is created in a method of its own: Mono loads the types of the form's fields
+    ' (FastReport) when it compiles the method that creates it, here after the handler is attached.
+    <System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)>
+    Private Function CreateForm() As Form
+        Return New Velveza.ReportViewerFormFR
+    End Function
 
 
     Private Sub LoadLocale()
@@ -66,7 +72,7 @@ Module ReportModule
             Do
                 Try
                     If File.Exists(s) Then
-                        r = System.Reflection.Assembly.LoadFile(s, AppDomain.CurrentDomain.Evidence)
+                        r = System.Reflection.Assembly.LoadFile(s)
                         If Not r Is Nothing Then Exit Do
                     End If
                 Catch ex As Exception
