@@ -37,15 +37,23 @@ Public Class VelvezaServer
         Return -2
     End Function
 
-    Public Overrides Function GetClientList(ByVal Name As String) As FileInfo()
+    ''' <summary>The entries of client.lst with their flags.</summary>
+    Private Function ReadList() As List(Of FileInfo)
         Dim list As New List(Of FileInfo)
         For Each line As String In File.ReadAllLines(Path.Combine(Folder, "client.lst"))
             Dim f As String() = line.Split(";"c)
             If f(0).Trim() = "" Then Continue For
             Dim flags As String = If(f.Length > 1, f(1), "")
-            Dim fi As New FileInfo With {.FileName = f(0).Trim(), .Version = "", .AssemblyName = "",
+            list.Add(New FileInfo With {.FileName = f(0).Trim(), .Version = "", .AssemblyName = "",
                 .Common = flags.Contains("Common"), .Main = flags.Contains("Main"),
-                .Compress = flags.Contains("Compress"), .MustRestart = flags.Contains("MustRestart")}
+                .Compress = flags.Contains("Compress"), .MustRestart = flags.Contains("MustRestart")})
+        Next
+        Return list
+    End Function
+
+    Public Overrides Function GetClientList(ByVal Name As String) As FileInfo()
+        Dim list As List(Of FileInfo) = ReadList()
+        For Each fi As FileInfo In list
             Dim fn As String = Path.Combine(Folder, fi.FileName)
             fi.Hash = CRC32(File.ReadAllBytes(fn)).ToString()
             Try
@@ -55,7 +63,6 @@ Public Class VelvezaServer
             Catch ex As BadImageFormatException
             End Try
             fi.Length = GetData(fi).Length
-            list.Add(fi)
         Next
         Return list.ToArray()
     End Function
@@ -73,7 +80,7 @@ Public Class VelvezaServer
     End Function
 
     Public Overrides Function GetClient(ByVal FileName As String, ByVal Part As Integer, ByRef Parts As Integer, ByRef Data As Byte()) As Boolean
-        Dim fi As FileInfo = GetClientList("").FirstOrDefault(Function(x) x.FileName = FileName)
+        Dim fi As FileInfo = ReadList().FirstOrDefault(Function(x) x.FileName = FileName)
         If fi Is Nothing Then Return False
         Dim all As Byte() = GetData(fi)
         Parts = Math.Max(1, (all.Length + PartSize - 1) \ PartSize)

@@ -38,7 +38,7 @@ Friend Module Harness
         Dim bin As String = Path.GetDirectoryName(GetType(Harness).Assembly.Location)
         If Server Is Nothing Then
             ServerFolder = NewTempFolder()
-            For Each fn As String In {"Server/users.txt", "Server/client.lst", "Server/Russian.frl", "VelvezaClient.dll", "VelvezaReportViewer.exe", "FastReport.dll"}
+            For Each fn As String In {"Server/users.txt", "Server/Russian.frl", "VelvezaClient.dll", "VelvezaReportViewer.exe", "FastReport.dll"}
                 File.Copy(Path.Combine(bin, fn), Path.Combine(ServerFolder, Path.GetFileName(fn)))
             Next
             Server = VelvezaSrv.ServerModule.StartServer(ServerFolder, TcpPort, HttpPort)
