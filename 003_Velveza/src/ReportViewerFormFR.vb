@@ -72,16 +72,17 @@ Public Class ReportViewerFormFR
 #Region "Обработчики событий формы"
 
     Private Sub ReportViewerForm_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
-        ' Activated fires on every activation; the flag makes the command-line files open only
+        ' Activated fires on every activation, also when an error box about a file closes; the
+        ' flag, cleared before the first file opens, makes the command-line files open only
         ' once, after the form is shown. Files that don't exist are skipped, and each opened file
         ' replaces the previous one in the preview.
         If OpenFlag Then
+            OpenFlag = False
             For Each argFileName As String In My.Application.CommandLineArgs
                 If IO.File.Exists(argFileName) Then
                    OpenFile(argFileName)
                 End If
             Next
-            OpenFlag = False
         End If
     End Sub
 
@@ -105,15 +106,21 @@ Public Class ReportViewerFormFR
 #Region "Подпрограммы и Функции"
 
     Private Sub OpenFile(ByVal OpenFileName As String)
+        Dim prev As FastReport.Report = fr
         Try
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
             fr = New FastReport.Report
             fr.LoadPrepared(OpenFileName)
             ReportSource = fr
             fr.ShowPrepared()
-            ' FileName changes only when loading and showing succeed.
+            ' The report shown before is released; FileName changes only when loading and
+            ' showing succeed.
+            If prev IsNot Nothing Then prev.Dispose()
             FileName = OpenFileName
         Catch ex As Exception
+            ' The report that failed is released and the one shown before stays.
+            If fr IsNot prev Then fr.Dispose()
+            fr = prev
             MessageBox.Show("Невозможно открыть отчёт!", "Ошибка!", _
                             MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally

@@ -36,6 +36,25 @@ Public Class ViewerTests
     End Sub
 
     <Fact>
+    Public Sub CommandLineFilesOpenOnceThoughTheErrorBoxActivatesTheFormAgain()
+        ' The runner's command line names the test assembly: a file that is no report.
+        Dim boxes As Integer
+        Using frm As New ReportViewerFormFR
+            Dim activated As Action = Sub() GetType(ReportViewerFormFR).GetMethod("ReportViewerForm_Activated", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(frm, {frm, EventArgs.Empty})
+            Using a As New Answerer(Function(f, t)
+                                        boxes += 1
+                                        ' Closing the box activates the form again.
+                                        If boxes = 1 Then activated()
+                                        Return DialogResult.OK
+                                    End Function)
+                frm.Show()
+                activated()
+            End Using
+        End Using
+        Assert.Equal(1, boxes)
+    End Sub
+
+    <Fact>
     Public Sub FastReportAndLocaleComeFromComponents()
         Dim folder As String = Harness.NewTempFolder()
         ReportModuleType.GetField("ComponentsPath", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, folder)
