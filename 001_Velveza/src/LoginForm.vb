@@ -41,9 +41,8 @@ Friend Class LoginForm
             If Value Is Nothing OrElse Value.Length = 0 Then
                 txtPassword.Text = ""
             Else
-                ' The box shows only a mask. mPassword keeps the assigned hash until a key is
-                ' released in the box, which replaces it with a hash of whatever the box then
-                ' holds.
+                ' The box shows only a mask. mPassword keeps the assigned hash until the user
+                ' edits the box, which replaces it with a hash of whatever the box then holds.
                 txtPassword.Text = "**********"
             End If
         End Set
@@ -104,14 +103,14 @@ Friend Class LoginForm
     ' Задание пароля
     Private Sub txtPassword_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles txtPassword.KeyUp
         ' задаем пароль
-        SetPassword()
+        If txtPassword.Modified Then SetPassword()
     End Sub
 
     '
     ' обновление пароля
     Friend Sub SetPassword()
-        ' Runs on every KeyUp in the password box, so mPassword follows the box text rather than
-        ' being read once on OK.
+        ' Runs on every KeyUp that follows an edit of the password box, so mPassword follows the
+        ' box text rather than being read once on OK.
         mPassword = HashPassword(txtPassword.Text.ToCharArray())
     End Sub
 

@@ -134,7 +134,7 @@ Friend Module MainModule
 	End Function
 
 	Private Function Authorize(Optional ByVal IgnoreReady As Boolean = False) As Integer
-		Return Authorize("", "", False)
+		Return Authorize("", "", IgnoreReady)
 	End Function
 
 	Private Function Authorize(ByVal ConnectString As String, ByVal LoginString As String, Optional ByVal IgnoreReady As Boolean = False) As Integer
@@ -318,7 +318,7 @@ Friend Module MainModule
 				Host = Host.Substring(i1 + 3)
 			End If
 
-			Dim i2 As Integer = If(i1 < 0, Host.IndexOf(":"), Host.IndexOf(":", i1 + 1))
+			Dim i2 As Integer = Host.IndexOf(":")
 			If i2 > 0 Then
 				Port = Host.Substring(i2 + 1)
 				Host = Host.Substring(0, i2)
@@ -401,6 +401,8 @@ Friend Module MainModule
 							SplashFrm.Close()
 							Return
 						End If
+						bgwLoad.RunWorkerAsync(4)
+						Return
 					End If
 				Else
 					bgwLoad.RunWorkerAsync(4)
@@ -442,6 +444,7 @@ Friend Module MainModule
 
 	Private Sub bgwLoadOthers_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgwLoadOthers.DoWork
 		Dim _arguments As Object() = DirectCast(e.Argument, Object())
+		LoadOthersWaiter = DirectCast(_arguments(2), Threading.ManualResetEvent)
 		Dim NeedLoad As Integer
 		LoadComponents(CInt(_arguments(0)), NeedLoad, Nothing, DirectCast(_arguments(1), String()))
 		e.Result = New Object() {_arguments, NeedLoad}
@@ -451,9 +454,9 @@ Friend Module MainModule
 
 	Private fi As FileInfo()
 	Private Function LoadComponents(ByVal Action As Integer, ByRef NeedLoad As Integer, ByVal progress As ProgressDelegate, Optional ByVal Files As String() = Nothing) As Boolean
-		MustRestart = False
-
 		If Action = 0 OrElse Action = 1 Then
+			'Шаги 2-5 продолжают ту же загрузку: перезапуск, нужный после шага 3, не сбрасываем
+			MustRestart = False
 			fi = CSRV.GetClientList("Start")
 		End If
 		If Action = 1 Then Return True
@@ -626,10 +629,17 @@ Friend Module MainModule
 	End Function
 
 	Private LoadingFrm As LoadingForm
+	Private LoadOthersWaiter As Threading.ManualResetEvent
 
 	Private Sub bgwLoadOthers_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwLoadOthers.RunWorkerCompleted
 		If Not e.Error Is Nothing Then
 			MessageBox.Show("В процессе загрузки произошла ошибка! Попробуйте ещё раз или обратитесь к администратору!" & vbCrLf & e.Error.Message, "Ошибка", MessageBoxButtons.OK, MessageBoxIcon.Error)
+			'Закрываем окно загрузки и отпускаем ожидающего, как и без ошибки
+			If LoadingFrm IsNot Nothing Then
+				LoadingFrm.Close()
+				LoadingFrm = Nothing
+			End If
+			LoadOthersWaiter.Set()
 			Return
 		End If
 
@@ -679,13 +689,13 @@ Friend Module MainModule
 
 		Dim arrAsm As Reflection.Assembly() = AppDomain.CurrentDomain.GetAssemblies()
 		For Each aa As Reflection.Assembly In arrAsm
-			If aa.FullName.Contains(argname.Name) Then
+			If aa.GetName().Name = argname.Name Then
 				Return aa
 			End If
 		Next aa
 
 		For Each lk As KeyValuePair(Of String, String) In ResolveListAll
-			If lk.Key.Contains(argname.Name) Then
+			If Path.GetFileNameWithoutExtension(lk.Key) = argname.Name Then
 				If Not ResolveList.ContainsKey(lk.Key) AndAlso Not bgwLoadOthers.IsBusy Then
 					Dim Waiter As New Threading.ManualResetEvent(False)
 					bgwLoadOthers.RunWorkerAsync(New Object() {4, New String() {lk.Key}, Waiter})
@@ -721,7 +731,7 @@ Friend Module MainModule
 
 		Dim arrAsm As Reflection.Assembly() = AppDomain.CurrentDomain.GetAssemblies()
 		For Each aa As Reflection.Assembly In arrAsm
-			If aa.FullName.Contains(argname.Name) Then
+			If aa.GetName().Name = argname.Name Then
 				Return aa
 			End If
 		Next aa

@@ -110,7 +110,9 @@ Friend Class OptionsForm
                 strHost = strHost.Substring(0, indexPort)
             End If
             Dim Velveza As IVelvezaSrv = CommonModule.CreateVelvezaInstance(strProtocol, strHost, strPort, TextBoxURI.Text)
-            If Not Velveza Is Nothing AndAlso Velveza.GetReady() Then
+            If Velveza Is Nothing Then
+                MessageBox.Show("Не удалось соединиться с сервером " & ComboBoxIP.Text & "!", "Ошибка соединения!", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            ElseIf Velveza.GetReady() Then
                 MessageBox.Show("Соединение установлено!", "Выполнено", MessageBoxButtons.OK, MessageBoxIcon.Information)
             Else
                 MessageBox.Show("Соединение установлено, но сервер к работе не готов!", "Выполнено", MessageBoxButtons.OK, MessageBoxIcon.Warning)

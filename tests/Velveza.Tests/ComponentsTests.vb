@@ -54,6 +54,38 @@ Public Class ComponentsTests
             Assert.Equal("После обновления требуется перезапуск приложения!", a.Seen(2))
         End Using
         Assert.True(File.Exists(Cached("FastReport.dll")))
+        Application.OpenForms.OfType(Of VelvezaClient.ClientForm)().First().Close()
+
+        ' A restart that the mandatory update asks for is still asked for after the other files.
+        Harness.Reset("VelvezaClient.dll;Common,Main,MustRestart")
+        Harness.Connect()
+        Using a As New Answerer(Function(f, t) If(t.StartsWith("После обновления"), DialogResult.Cancel, DialogResult.Yes))
+            DirectCast(Harness.GetField("_bgwLoad"), System.ComponentModel.BackgroundWorker).RunWorkerAsync(1)
+            Harness.PumpUntil(Function() a.Seen.Any(Function(s) s.StartsWith("Невозможно загрузить приложение!")))
+            Assert.Equal("После обновления требуется перезапуск приложения!", a.Seen(1))
+        End Using
+
+        ' Declining the mandatory update and working on goes on to the other files.
+        Harness.Reset("FastReport.dll;Common" & vbLf & "VelvezaClient.dll;Main")
+        Harness.Connect()
+        Using a As New Answerer(Function(f, t) If(t.StartsWith("Сервер предлагает загрузить обязательное"), DialogResult.No, DialogResult.Yes))
+            DirectCast(Harness.GetField("_bgwLoad"), System.ComponentModel.BackgroundWorker).RunWorkerAsync(1)
+            Harness.PumpUntil(Function() a.Seen.Count = 3)
+            Assert.StartsWith("Сервер предлагает загрузить дополнительные обновления", a.Seen(2))
+            Harness.PumpUntil(Function() Application.OpenForms.OfType(Of VelvezaClient.ClientForm)().Any())
+        End Using
+        Application.OpenForms.OfType(Of VelvezaClient.ClientForm)().First().Close()
+        Assert.False(File.Exists(Cached("FastReport.dll")))
+    End Sub
+
+    <Fact>
+    Public Sub ResolverAnswersOnlyTheAssemblyOfThatName()
+        ' SyneLix.Bars is loaded; SyneLix is neither loaded nor a component.
+        AppDomain.CurrentDomain.DefineDynamicAssembly(New Reflection.AssemblyName("SyneLix.Bars"), Reflection.Emit.AssemblyBuilderAccess.Run)
+        Dim args As New ResolveEventArgs("SyneLix, Version=1.0.0.0, Culture=neutral, PublicKeyToken=null")
+        For Each handler As String In {"MyResolveEventHandler", "MyResolveEventHandlerIVelvezaSrv"}
+            Assert.Null(MainModuleType.GetMethod(handler, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {Nothing, args}))
+        Next
     End Sub
 
     <Fact>
@@ -67,6 +99,15 @@ Public Class ComponentsTests
         Dim frm As VelvezaClient.ClientForm = Application.OpenForms.OfType(Of VelvezaClient.ClientForm)().First()
         Assert.StartsWith("Пользователь: 1", frm.LabelUser.Text)
         Assert.False(MainModule.SplashFrm.Visible)
+
+        ' A fetch that fails closes LoadingForm and gives no file.
+        Harness.FetchFails = True
+        Using a As New Answerer(Function(f, t) If(TypeOf f Is LoadingForm, DialogResult.None, DialogResult.Yes))
+            Assert.Equal("", CallPrivate("GetDistribFile", "VelvezaReportViewer.exe"))
+            Assert.Contains(a.Seen, Function(s) s.StartsWith("В процессе загрузки произошла ошибка!"))
+        End Using
+        Harness.PumpUntil(Function() Not Application.OpenForms.OfType(Of LoadingForm)().Any())
+        Harness.FetchFails = False
 
         ' The file is held back until LoadingForm is seen.
         Harness.FetchGate.Reset()

@@ -15,14 +15,20 @@ Friend Module Harness
     Private Server As VelvezaSrv.VelvezaServer
     ''' <summary>While reset, the server holds every file part back.</summary>
     Friend ReadOnly FetchGate As New Threading.ManualResetEvent(True)
+    ''' <summary>While set, the server is not ready, or fails to send a file part.</summary>
+    Friend NotReady, FetchFails As Boolean
 
     Private Class GatedServer
         Inherits VelvezaSrv.VelvezaServer
         Public Sub New(ByVal Folder As String)
             MyBase.New(Folder)
         End Sub
+        Public Overrides Function GetReady() As Boolean
+            Return Not NotReady
+        End Function
         Public Overrides Function GetClient(ByVal FileName As String, ByVal Part As Integer, ByRef Parts As Integer, ByRef Data As Byte()) As Boolean
             FetchGate.WaitOne()
+            If FetchFails Then Throw New IOException("The connection was lost.")
             Return MyBase.GetClient(FileName, Part, Parts, Data)
         End Function
     End Class
@@ -44,6 +50,8 @@ Friend Module Harness
             Server = VelvezaSrv.ServerModule.StartServer(ServerFolder, TcpPort, HttpPort)
         End If
         FetchGate.Set()
+        NotReady = False
+        FetchFails = False
         RemotingServices.Disconnect(Server)
         Server = New GatedServer(ServerFolder)
         RemotingServices.Marshal(Server, "Velveza/CalberixVelvezaServer")
@@ -55,6 +63,7 @@ Friend Module Harness
         MainModule.MainSetting.ConnectionSettings.Port = TcpPort.ToString()
         MainModule.SplashFrm = New SplashForm
         SetField("AppContext", New ApplicationContext(MainModule.SplashFrm))
+        SetField("Client", Nothing)
         DirectCast(GetField("ResolveList"), IDictionary).Clear()
         DirectCast(GetField("ResolveListAll"), IDictionary).Clear()
     End Sub

@@ -31,12 +31,27 @@ Public Class SignInTests
         saved.ConnectionSettings.Port = TcpPort.ToString()
         Dim mask As String = Nothing
         Using a As New Answerer(Function(f, t)
-                                    mask = DirectCast(f, LoginForm).txtPassword.Text
+                                    If mask IsNot Nothing Then Return DialogResult.Cancel
+                                    Dim box As TextBox = DirectCast(f, LoginForm).txtPassword
+                                    mask = box.Text
+                                    ' Tabbing into the box leaves a KeyUp there: the saved hash stays.
+                                    GetType(Control).GetMethod("OnKeyUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, {New KeyEventArgs(Keys.Tab)})
                                     Return DialogResult.OK
                                 End Function)
             Assert.Equal(1, Harness.Authorize("", ""))
         End Using
         Assert.Equal("**********", mask)
+    End Sub
+
+    <Fact>
+    Public Sub ServerNotReadyRefusesUnlessReadinessIsIgnored()
+        Harness.Reset()
+        Harness.NotReady = True
+        Assert.Equal(-1, Harness.Authorize("", "Administrator/admin"))
+        MainModule.MainSetting.UserPassword = Convert.ToBase64String(HashPassword("admin".ToCharArray()))
+        Using a As New Answerer(Function(f, t) DialogResult.OK)
+            Assert.Equal(1, CInt(Harness.CallPrivate("Authorize", True)))
+        End Using
     End Sub
 
     <Fact>
