@@ -1,5 +1,5 @@
 ' Stand-in for the commercial FastReport library: only the members that the report viewer
-' (003_Velveza) calls. A prepared report here is a plain XML file:
+' (VelvezaReportViewer) calls. A prepared report here is a plain XML file:
 '   <preparedreport><page>text of page 1</page><page>...</page></preparedreport>
 Imports System.Drawing
 Imports System.Windows.Forms
