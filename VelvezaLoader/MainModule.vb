@@ -89,13 +89,13 @@ Friend Module MainModule
 			MainSetting = New MainSettings
 		End If
 
-		Dim ConnectHost As String = ""
+		Dim CustomHost As String = ""
 		Dim LoginString As String = ""
 
 		If e.Argument IsNot Nothing AndAlso TypeOf e.Argument Is String() Then
 			Dim arr As String() = DirectCast(e.Argument, String())
 			If arr.Length >= 1 Then
-				ConnectHost = arr(0)
+				CustomHost = arr(0)
 			End If
 			If arr.Length >= 2 Then
 				LoginString = arr(1)
@@ -103,7 +103,7 @@ Friend Module MainModule
 			End If
 		End If
 
-		e.Result = Authorize(ConnectHost, LoginString)
+		e.Result = Authorize(CustomHost, LoginString)
 	End Sub
 
 	Private Sub bgwAutorize_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles bgwAutorize.RunWorkerCompleted
@@ -334,11 +334,11 @@ Friend Module MainModule
 
 	Private Sub SetEncryptionMode(ByVal Enable As Boolean)
 		Try
-			SetEncryptionModeStub(Enable)
+			SetEncryptionModeCore(Enable)
 		Catch ex As Exception
 		End Try
 	End Sub
-	Private Sub SetEncryptionModeStub(ByVal Enable As Boolean)
+	Private Sub SetEncryptionModeCore(ByVal Enable As Boolean)
 		EncriptionEnable = Enable
 	End Sub
 
