@@ -118,7 +118,7 @@ Friend Class OptionsForm
                 MessageBox.Show("Соединение установлено, но сервер к работе не готов!", "Выполнено", MessageBoxButtons.OK, MessageBoxIcon.Warning)
             End If
         Catch ex As Exception
-            MessageBox.Show("Не удалось соединиться с сервером " & ComboBoxIP.Text & "!" & Chr(13) & ex.Message, "Ошибка соединения!", MessageBoxButtons.OK, MessageBoxIcon.Warning)
+            MessageBox.Show("Не удалось соединиться с сервером " & ComboBoxIP.Text & "!" & vbCr & ex.Message, "Ошибка соединения!", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         End Try
     End Sub
 
