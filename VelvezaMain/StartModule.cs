@@ -3,12 +3,9 @@ using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 
-using Microsoft.VisualBasic.CompilerServices;
-
 namespace Velveza
 {
-    [StandardModule]
-    internal sealed class StartModule
+    internal static class StartModule
     {
         [STAThread]
         public static void Main()
@@ -18,7 +15,7 @@ namespace Velveza
             string componentsFolder = Path.Combine(dataFolder, "Components");
             string loaderPath = "";
 
-            if (!(My.MyProject.Computer.Keyboard.ShiftKeyDown & My.MyProject.Computer.Keyboard.CtrlKeyDown))
+            if (!(My.MyProject.Computer.Keyboard.ShiftKeyDown && My.MyProject.Computer.Keyboard.CtrlKeyDown))
             {
                 Version bestVersion = new Version();
                 if (Directory.Exists(componentsFolder))
@@ -37,7 +34,7 @@ namespace Velveza
                         }
                         catch (Exception ex)
                         {
-                            MessageBox.Show("Ошибка доступа к папке " + componentsFolder + "\r" + ex.Message, "Внимание!", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                            MessageBox.Show("Ошибка доступа к папке " + componentsFolder + "\r" + ex.Message, "Внимание!", MessageBoxButtons.OK, MessageBoxIcon.Error);
                         }
                     }
                 }
@@ -53,7 +50,7 @@ namespace Velveza
                 }
                 catch (Exception ex)
                 {
-                    MessageBox.Show("Ошибка доступа к файлу " + localPath + "\r" + ex.Message, "Внимание!", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                    MessageBox.Show("Ошибка доступа к файлу " + localPath + "\r" + ex.Message, "Внимание!", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 }
 
                 if (loaderPath == "")
@@ -106,7 +103,7 @@ namespace Velveza
             }
             catch (Exception ex)
             {
-                MessageBox.Show("Ошибка доступа к файлу " + fileName + "\r" + ex.Message, "Внимание!", MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                MessageBox.Show("Ошибка доступа к файлу " + fileName + "\r" + ex.Message, "Внимание!", MessageBoxButtons.OK, MessageBoxIcon.Error);
                 return false;
             }
 
